@@ -165,7 +165,6 @@ Partial Public Class SwAddin
         Dim n As Integer
         Dim Pos As Integer
         Dim StartPos As Integer
-        Dim sRet As String
 
         Dim newFilename As String
         Dim PATTERN As String
@@ -219,7 +218,7 @@ Partial Public Class SwAddin
             MsgBox("XXX_FileOpen = " & sFileName)
         End If
 
-        Return sRet
+        Return sFileName
     End Function
 #End Region
 
@@ -580,7 +579,7 @@ Partial Public Class SwAddin
 #Region "论坛附加"
     Sub ShowPMP()
         Dim saveAsForm As Object
-        saveAsForm = New SWsaveAs
+        saveAsForm = New SWFastPreservation
         saveAsForm.Show()
     End Sub
     Sub BrushYards()
@@ -592,7 +591,7 @@ Partial Public Class SwAddin
     ''' </summary>
     Sub SaveParticipate()
         Dim saveAsForm As Object
-        saveAsForm = New SWsaveAs
+        saveAsForm = New SWFastPreservation
         saveAsForm.saveLogo = "另存去参"
         saveAsForm.Show()
     End Sub
