@@ -269,7 +269,7 @@ Partial Public Class SwAddin
         ' The fifth argument is the image index in the toolbar bitmap strips, 0 to 3. Callback
         ' names must match methods of this class.
         cmdIndex0 = cmdGroup.AddCommandItem("快速保存", -1, "快速保存", "快速保存", 0, "CreateCube", "", mainItemID1)
-        cmdIndex1 = cmdGroup.AddCommandItem("文件另存", -1, "文件另存", "文件另存", 1, "ShowPMP", "", mainItemID2)
+        cmdIndex1 = cmdGroup.AddCommandItem("文件另存", -1, "文件另存", "文件另存", 1, "ShowPMP", "PMPEnable", mainItemID2)
         cmdIndex2 = cmdGroup.AddCommandItem("文件刷码", -1, "文件刷码", "文件刷码", 2, "BrushYards", "", mainItemID3)
         cmdIndex3 = cmdGroup.AddCommandItem("另存去参", -1, "另存去参", "另存去参", 3, "SaveParticipate", "", mainItemID4)
 

@@ -45,8 +45,12 @@ Public MustInherit Class AddinFixture
         Return Application.OpenForms.OfType(Of T)().Single(Function(f) Not f.IsDisposed)
     End Function
 
-    Protected Sub Click(button As String)
-        Window.Controls.OfType(Of ToolStrip)().SelectMany(Function(bar) bar.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = button).PerformClick()
+    Protected Function Button(text As String) As ToolStripItem
+        Return Window.Controls.OfType(Of ToolStrip)().SelectMany(Function(bar) bar.Items.Cast(Of ToolStripItem)()).Single(Function(i) i.Text = text)
+    End Function
+
+    Protected Sub Click(text As String)
+        Button(text).PerformClick()
     End Sub
 
     Protected Shared Function Prop(doc As ModelDoc2, name As String) As String

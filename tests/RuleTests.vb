@@ -144,9 +144,11 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Sub EnableCallbacksGreyOutWithoutADocument()
-        Assert.Equal({0, 0}, {Addin.CSEnable(), Addin.EnableTest()})
+    Sub EnableCallbacksGreyItemsOutWithoutADocument()
+        Assert.Equal({0, 0, 0}, {Addin.CSEnable(), Addin.EnableTest(), Addin.PMPEnable()})
+        Assert.False(Button("文件另存").Enabled)
         Session.NewDocument(1)
-        Assert.Equal({1, 1}, {Addin.CSEnable(), Addin.EnableTest()})
+        Assert.Equal({1, 1, 1}, {Addin.CSEnable(), Addin.EnableTest(), Addin.PMPEnable()})
+        Assert.True(Button("文件另存").Enabled)
     End Sub
 End Class
