@@ -261,6 +261,8 @@ Namespace SolidWorks.Interop.sldworks
             Dim lines = Properties.Select(Function(p) p.Key & "=" & p.Value).ToList()
             For Each component In Components
                 lines.Add("+" & Uri.UnescapeDataString(folder.MakeRelativeUri(New Uri(component.Path)).ToString()))
+            Next
+            For Each component In Components.Distinct()
                 component.Save()
             Next
             IO.File.WriteAllLines(Path, lines)
@@ -443,12 +445,9 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Class ICommandTab
         Friend DocType As Integer, Name As String
-        Friend ReadOnly Boxes As New List(Of CommandTabBox)
 
         Public Function AddCommandTabBox() As CommandTabBox
-            Dim box As New CommandTabBox
-            Boxes.Add(box)
-            Return box
+            Return New CommandTabBox
         End Function
 
         Public Function AddSeparator(box As CommandTabBox, CommandID As Integer) As CommandTabBox
@@ -461,10 +460,7 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Public Class CommandTabBox
-        Friend CommandIDs As Integer()
-
         Public Function AddCommands(CommandIDs As Object, TextDisplayStyles As Object) As Boolean
-            Me.CommandIDs = CommandIDs
             Return True
         End Function
     End Class

@@ -196,8 +196,9 @@ Friend Class MainWindow
             For Each item In group.Items
                 Dim target = item
                 Dim run As EventHandler = Sub() Session.CallBack(target.Cookie, target.Callback)
-                bar.Items.Add(New ToolStripButton(item.Text, ToolIcon(group, item.ImageIndex), run) With {.Enabled = Session.Enabled(item), .ToolTipText = item.Hint, .TextImageRelation = TextImageRelation.ImageBeforeText})
-                menu.DropDownItems.Add(New ToolStripMenuItem(item.Text, Nothing, run) With {.Enabled = Session.Enabled(item)})
+                Dim enabled = Session.Enabled(item)
+                bar.Items.Add(New ToolStripButton(item.Text, ToolIcon(group, item.ImageIndex), run) With {.Enabled = enabled, .ToolTipText = item.Hint, .TextImageRelation = TextImageRelation.ImageBeforeText})
+                menu.DropDownItems.Add(New ToolStripMenuItem(item.Text, Nothing, run) With {.Enabled = enabled})
             Next
             If group.HasToolbar Then Controls.Add(bar)
             If group.HasMenu Then menus.Items.Add(menu)
