@@ -50,7 +50,7 @@ Public Class SWFastPreservation
         Dim swModelDocExt As ModelDocExtension
         swModelDocExt = swModel.Extension
 
-        Dim filePath As String = swRootComp.GetPathName
+        Dim filePath As String = swModel.GetPathName
         Dim FileName As String = ""
         Dim Name As String = ""
         Dim ControlType As String = ""
@@ -59,7 +59,7 @@ Public Class SWFastPreservation
         Dim ProduceCodeP As String = ""
         Dim iTime As String = ""
         Dim iTimeP As String = ""
-        Dim swModelDocExt1 As ModelDocExtension = swRootComp.GetModelDoc2.Extension
+        Dim swModelDocExt1 As ModelDocExtension = swModel.Extension
         Dim swCustPropMgr As CustomPropertyManager = swModelDocExt1.CustomPropertyManager("")
         swFeatMgr = swModel.FeatureManager
 
@@ -184,14 +184,14 @@ Public Class SWFastPreservation
         swRootComp = swConf.GetRootComponent3(True)
         Dim swModelDocExt As ModelDocExtension
         swModelDocExt = swModel.Extension
-        Dim filePath As String = swRootComp.GetPathName
+        Dim filePath As String = swModel.GetPathName
         Dim FileName As String = ""
         ' Name holds the serial number from TextBox1, and ControlType holds the typed name from
         ' TextBox2.
         Dim Name As String = TextBox1.Text
         Dim ControlType As String = TextBox2.Text
         Dim ProduceCode As String = ComboBox1.Text
-        Dim swModelDocExt1 As ModelDocExtension = swRootComp.GetModelDoc2.Extension
+        Dim swModelDocExt1 As ModelDocExtension = swModel.Extension
         Dim swCustPropMgr As CustomPropertyManager = swModelDocExt1.CustomPropertyManager("")
         swFeatMgr = swModel.FeatureManager
         Dim OldName As String = Name + "_" + ControlType
@@ -227,6 +227,7 @@ Public Class SWFastPreservation
             Dim swExportPdfData As ExportPdfData
 
             msg = swModelDocExt.SaveAs(SaveFileBox.FileName.ToString(), 0, 1, swExportPdfData, errors, warnings)
+            If Not msg Then Exit Sub
         ElseIf (result = System.Windows.Forms.DialogResult.Cancel) Then
             Exit Sub
         End If

@@ -81,6 +81,9 @@ Public Class SWForm
         swConfMgr = swModel.ConfigurationManager
         swConf = swConfMgr.ActiveConfiguration
         swRootComp = swConf.GetRootComponent3(True)
+        If (swRootComp Is Nothing) Then
+            Return
+        End If
         Dim sTitle As String = ""
         Dim Value As String = ""
         Dim ResolvedValue As String = ""
@@ -115,6 +118,9 @@ Public Class SWForm
         swConfMgr = swModel.ConfigurationManager
         swConf = swConfMgr.ActiveConfiguration
         swRootComp = swConf.GetRootComponent3(True)
+        If (swRootComp Is Nothing) Then
+            Return
+        End If
         Dim sTitle As String = ""
         Dim sOutputText As String = ""
         Dim UPLOAD_SOFT_TYPE1 As String = ""
@@ -149,8 +155,8 @@ Public Class SWForm
                 ' numbered, yet the success message below still shows.
                 If swModel.GetType = 2 Then
                     ' The subassembly pass must run first. NewTraverseComponent keeps any code
-                    ' that already contains First and uses it as the source of the prefix for that
-                    ' assembly's children, so parts end up hung under the codes given here.
+                    ' that already starts with First and uses it as the source of the prefix for
+                    ' that assembly's children, so parts end up hung under the codes given here.
                     SLDASMTraverseComponent(swRootComp, 1, Value, strFrist)
                     NewTraverseComponent(swRootComp, 1, strFrist, Value)
                 End If
@@ -249,6 +255,7 @@ Public Class SWForm
         vChildComp = swComp.GetChildren
         For i = 0 To UBound(vChildComp)
             swChildComp = vChildComp(i)
+            If swChildComp.GetModelDoc2 Is Nothing Then Continue For
             Dim swCustPropMgr As CustomPropertyManager
             Dim swDocExt As ModelDocExtension
             swDocExt = swChildComp.GetModelDoc2.Extension
@@ -281,14 +288,14 @@ Public Class SWForm
                 ' Only in-house components (制造类型 = 自制件) that are either in state 正在工作 at revision
                 ' A or have no lifecycle state get a code. All others pass an empty code down.
                 If (OOCC.Equals("自制件") And Value1.Equals("正在工作") And Value3.Equals("A")) Or (OOCC.Equals("自制件") And Value1.Equals("")) Then
-                    ' A code that contains First anywhere is kept and becomes the children's
+                    ' A code that starts with First and a dot is kept and becomes the children's
                     ' parent code. Otherwise a new serial is drawn and written to both 物料编码 and
                     ' 代号.
-                    If (Value.Equals("") Or Not Value.Contains(First)) Then ' 判断去掉这个值是否为空
-                        GetsMaxWater(nLevel, NewWater, sCode, "1", Prefix, Prefixs) '获取流水号最大数并写入日志表
+                    If (Value.Equals("") Or Not Value.StartsWith(First & ".")) Then ' 判断去掉这个值是否为空
+                        GetsMaxWater(nLevel, NewWater, sCode, "1", (Prefix), Prefixs) '获取流水号最大数并写入日志表
                         swCustPropMgr.Set2("物料编码", sCode)
                         swCustPropMgr.Set2("代号", sCode)
-                    ElseIf (Not Value.Equals("")) And Value.Contains(First) Then
+                    ElseIf (Not Value.Equals("")) And Value.StartsWith(First & ".") Then
                         sCode = Value
                     End If
                 End If
@@ -296,9 +303,9 @@ Public Class SWForm
 
             End If
 
-            ' TruncatePrefixesLevels and GetsMaxWater both change Prefix ByRef. When WriteVaule is
-            ' empty nothing resets it, so a value narrowed for one child carries into later
-            ' siblings.
+            ' TruncatePrefixesLevels changes Prefix ByRef, but GetsMaxWater gets a copy. When
+            ' WriteVaule is empty nothing resets Prefix, so a value that GetsMaxWater narrowed for
+            ' one child would carry into later siblings.
             SLDASMTraverseComponent(swChildComp, nLevel + 1, sCode, Prefix)
 
         Next i
@@ -317,6 +324,7 @@ Public Class SWForm
         vChildComp = swComp.GetChildren
         For i = 0 To UBound(vChildComp)
             swChildComp = vChildComp(i)
+            If swChildComp.GetModelDoc2 Is Nothing Then Continue For
             Dim swCustPropMgr As CustomPropertyManager
             Dim swDocExt As ModelDocExtension
             swDocExt = swChildComp.GetModelDoc2.Extension
@@ -391,6 +399,7 @@ Public Class SWForm
 
         For i = 0 To UBound(vChildComp) ' 逐层遍历装配体
             swChildComp = vChildComp(i)
+            If swChildComp.GetModelDoc2 Is Nothing Then Continue For
             Dim swCustPropMgr As CustomPropertyManager
             Dim swDocExt As ModelDocExtension
             swDocExt = swChildComp.GetModelDoc2.Extension
@@ -419,7 +428,7 @@ Public Class SWForm
             End If
             Dim sCode As String = ""
             If (OOCC.Equals("自制件") And Value1.Equals("正在工作") And Value3.Equals("A")) Or (OOCC.Equals("自制件") And Value1.Equals("")) Then
-                If (Value.Equals("") Or Not Value.Contains(First)) Then ' 判断去掉这个值是否为空
+                If (Value.Equals("") Or Not Value.StartsWith(First & ".")) Then ' 判断去掉这个值是否为空
                     If UCase(strPaths).EndsWith(".SLDASM") Then
                         GetsMaxWater(nLevel, NewWater, sCode, "1", Prefix, Prefixs) '获取流水号最大数并写入日志表
                     Else
@@ -427,7 +436,7 @@ Public Class SWForm
                     End If
                     swCustPropMgr.Set2("物料编码", sCode)
                     swCustPropMgr.Set2("代号", sCode)
-                ElseIf (Not Value.Equals("")) And Value.Contains(First) Then
+                ElseIf (Not Value.Equals("")) And Value.StartsWith(First & ".") Then
                     sCode = Value
                 End If
             Else

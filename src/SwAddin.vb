@@ -75,9 +75,11 @@ Partial Public Class SwAddin
         addinkey.SetValue(Nothing, 0)
         addinkey.SetValue("Description", thisAddin.Description)
         addinkey.SetValue("Title", thisAddin.Title)
+        addinkey.Close()
 
         addinkey = Registry.CurrentUser.CreateSubKey("Software\SOLIDWORKS\AddInsStartup\{" & t.GUID.ToString() & "}")
         addinkey.SetValue(Nothing, thisAddin.LoadAtStartup, RegistryValueKind.DWord)
+        addinkey.Close()
     End Sub
 
     <ComUnregisterFunctionAttribute()> _

@@ -90,7 +90,7 @@ Public Class JobTests
 
     <Fact>
     Sub NumberingGivesEveryQualifyingComponentACode()
-        Dim top = Doc("top.SLDASM", "物料编码=NUM.00.00.00", "UPLOAD_SOFT_TYPE=com.obrivio.pdm.ProjectProduct", "+sub.SLDASM", "+bought.SLDPRT")
+        Dim top = Doc("top.SLDASM", "物料编码=NUM.00.00.00", "UPLOAD_SOFT_TYPE=com.obrivio.pdm.ProjectProduct", "+suppressed.SLDASM", "+sub.SLDASM", "+bought.SLDPRT")
         Doc("sub.SLDASM", "制造类型=自制件", "+p.SLDPRT")
         Doc("p.SLDPRT", "制造类型=自制件")
         Doc("bought.SLDPRT", "制造类型=外购件")
@@ -154,7 +154,7 @@ Public Class JobTests
         Doc("k.SLDPRT", "制造类型=自制件")
         Dim drawing = Doc("k.SLDDRW", "sheet = A3")
         Doc("o.SLDPRT", "制造类型=外购件")
-        Dim top = Open(Doc("t.SLDASM", "+k.SLDPRT", "+o.SLDPRT"))
+        Dim top = Open(Doc("t.SLDASM", "+suppressed.SLDPRT", "+k.SLDPRT", "+o.SLDPRT"))
         Click("文件刷码")
         Shown(Of SWForm)().DrwTraverseComponent(top.ConfigurationManager.ActiveConfiguration.GetRootComponent3(True))
         Assert.Equal({"sheet=A3"}, IO.File.ReadAllLines(drawing))

@@ -122,11 +122,29 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Sub NumberingRefusesAnEmptyTopCode()
+    Sub NumberingRefusesAnEmptyTopCodeAndLeavesAPartAlone()
         Open(Doc("e.SLDASM", "UPLOAD_SOFT_TYPE=com.obrivio.pdm.ProjectProduct"))
         Click("文件刷码")
         Dim form = Shown(Of SWForm)()
         Assert.Equal({"请先填写顶层编码再执行此操作！"}, Answer(AddressOf form.Button1.PerformClick))
+        form.Close()
+        Dim part = Open(Doc("p.SLDPRT", "物料编码=E.00.00.00", "UPLOAD_SOFT_TYPE=com.obrivio.pdm.AssemPart"))
+        Click("文件刷码")
+        Assert.Empty(Answer(AddressOf Shown(Of SWForm)().Button1.PerformClick))
+        Assert.Equal("E.00.00.00", Prop(part, "物料编码"))
+    End Sub
+
+    <Fact>
+    Sub NumberingStartsEachSiblingBelowAnAssemblyWithoutCodeFromTheSamePrefix()
+        Doc("a.SLDASM", "制造类型=自制件", "+b.SLDASM")
+        Doc("b.SLDASM", "制造类型=自制件", "+c.SLDASM")
+        Doc("c.SLDASM", "制造类型=外购件", "+d1.SLDASM", "+d2.SLDASM")
+        Doc("d1.SLDASM", "制造类型=自制件")
+        Doc("d2.SLDASM", "制造类型=自制件")
+        Open(Doc("top.SLDASM", "物料编码=SIB.00.00.00", "UPLOAD_SOFT_TYPE=com.obrivio.pdm.ProjectProduct", "+a.SLDASM"))
+        Click("文件刷码")
+        Answer(AddressOf Shown(Of SWForm)().Button1.PerformClick)
+        Assert.Equal({"SIB.01.01A.00", "SIB.01.01B.00"}, {"d1", "d2"}.Select(Function(d) Prop(Session.Find(Path.Combine(Folder, d & ".SLDASM")), "物料编码")))
     End Sub
 
     <Fact>

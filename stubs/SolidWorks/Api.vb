@@ -213,7 +213,7 @@ Namespace SolidWorks.Interop.sldworks
         Private Event PartDestroyNotify2 As DPartDocEvents_DestroyNotify2EventHandler Implements PartDoc.DestroyNotify2
         Private Event AssemblyDestroyNotify2 As DAssemblyDocEvents_DestroyNotify2EventHandler Implements AssemblyDoc.DestroyNotify2
         Private Event DrawingDestroyNotify2 As DDrawingDocEvents_DestroyNotify2EventHandler Implements DrawingDoc.DestroyNotify2
-        Friend Path As String = "", Title As String, DocType As Integer, Shown As Boolean
+        Friend Path As String = "", Title As String, DocType As Integer, Shown, Suppressed As Boolean
         Friend ReadOnly Properties As New Dictionary(Of String, String)
         Friend ReadOnly Components As New List(Of ModelDoc2)
         Private ReadOnly view As New ModelView
@@ -256,7 +256,7 @@ Namespace SolidWorks.Interop.sldworks
 
         ''' <summary>Writes the document and, like an assembly's save, the components it loaded.</summary>
         Public Sub Save()
-            If Path = "" Then Return
+            If Path = "" OrElse Suppressed Then Return
             Dim folder = New Uri(IO.Path.GetDirectoryName(Path) & "/")
             Dim lines = Properties.Select(Function(p) p.Key & "=" & p.Value).ToList()
             For Each component In Components
@@ -286,7 +286,9 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Class Configuration
         Friend Doc As ModelDoc2
+        ''' <summary>As in SOLIDWORKS, only an assembly has a root component; a part or drawing gives Nothing.</summary>
         Public Function GetRootComponent3(Resolve As Boolean) As Component2
+            If Doc.DocType <> swDocumentTypes_e.swDocASSEMBLY Then Return Nothing
             Return New Component2 With {.Doc = Doc, .Number = 1}
         End Function
     End Class
@@ -304,8 +306,9 @@ Namespace SolidWorks.Interop.sldworks
             Return Doc.Path
         End Function
 
+        ''' <summary>Nothing for a suppressed component, as in SOLIDWORKS.</summary>
         Public Function GetModelDoc2() As Object
-            Return Doc
+            Return If(Doc.Suppressed, Nothing, Doc)
         End Function
 
         Public Function GetChildren() As Object

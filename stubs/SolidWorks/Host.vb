@@ -34,7 +34,10 @@ Namespace SolidWorks.Interop.sldworks
             Return Docs.FirstOrDefault(Function(d) d.Path = name OrElse d.Title = name)
         End Function
 
-        ''' <summary>Reads a document file and the components it names; an open file is not read again.</summary>
+        ''' <summary>
+        ''' Reads a document file and the components it names; an open file is not read again. A component
+        ''' whose file is missing is suppressed, as SOLIDWORKS offers when it can't find a file.
+        ''' </summary>
         Friend Function Load(file As String) As ModelDoc2
             file = IO.Path.GetFullPath(file)
             Dim doc = Find(file)
@@ -43,7 +46,8 @@ Namespace SolidWorks.Interop.sldworks
             Docs.Add(doc)
             For Each line In IO.File.ReadAllLines(file)
                 If line.StartsWith("+") Then
-                    doc.Components.Add(Load(IO.Path.Combine(IO.Path.GetDirectoryName(file), line.Substring(1).Trim())))
+                    Dim child = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(file), line.Substring(1).Trim()))
+                    doc.Components.Add(If(IO.File.Exists(child), Load(child), New ModelDoc2 With {.Path = child, .Title = IO.Path.GetFileName(child), .Suppressed = True}))
                 ElseIf line.Contains("=") Then
                     doc.Properties(line.Substring(0, line.IndexOf("=")).Trim()) = line.Substring(line.IndexOf("=") + 1).Trim()
                 End If
@@ -218,7 +222,7 @@ Friend Class MainWindow
         windowMenu.DropDownItems.Add(theme)
         Tree.Nodes.Clear()
         If Session.Active IsNot Nothing Then
-            Tree.Nodes.Add(Node(Session.Active.ConfigurationManager.ActiveConfiguration.GetRootComponent3(True)))
+            Tree.Nodes.Add(Node(New Component2 With {.Doc = Session.Active, .Number = 1}))
             Tree.ExpandAll()
         End If
         Text = "SOLIDWORKS (stand-in)" & If(Session.Active Is Nothing, "", " - " & Session.Active.Title)
@@ -231,7 +235,7 @@ Friend Class MainWindow
     End Function
 
     Private Shared Function Node(component As Component2) As TreeNode
-        Dim doc = CType(component.GetModelDoc2(), ModelDoc2)
+        Dim doc = component.Doc
         Dim result As New TreeNode(component.Name2 & "   " & doc.GetPathName())
         For Each p In doc.Properties
             result.Nodes.Add(New TreeNode(p.Key & " = " & p.Value) With {.ForeColor = Color.DimGray})
