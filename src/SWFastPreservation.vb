@@ -38,8 +38,8 @@ Public Class SWFastPreservation
         If swModel Is Nothing Then
             Exit Sub
         End If
-        ' Type 3 documents are only saved and are never numbered.
-        If swModel.GetType = 3 Then
+        ' Drawings are only saved and are never numbered.
+        If swModel.GetType = swDocumentTypes_e.swDocDRAWING Then
             swModel.Save()
             Me.Close()
             Exit Sub
@@ -85,7 +85,7 @@ Public Class SWFastPreservation
                 ComboBox1.Text = ControlType
 
             End If
-            If swModel.GetType = 2 Then
+            If swModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                 Label4.Text = "新名称.SLDASM)"
             Else
                 Label4.Text = "新名称.SLDPRT)"
@@ -174,7 +174,7 @@ Public Class SWFastPreservation
         If swModel Is Nothing Then
             Exit Sub
         End If
-        If swModel.GetType = 3 Then
+        If swModel.GetType = swDocumentTypes_e.swDocDRAWING Then
             swModel.Save()
             Me.Close()
             Exit Sub
@@ -201,7 +201,7 @@ Public Class SWFastPreservation
         SaveFileBox.Title = "快速保存"
 
 
-        If swModel.GetType = 2 Then
+        If swModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
             ' The default file name is serial_name, for example "000042_Bracket.SLDASM".
             SaveFileBox.FileName = Name + "_" + ControlType + ".SLDASM"
             SaveFileBox.Filter = "装配体(*.SLDASM*)|*.SLDASM"

@@ -151,9 +151,9 @@ Public Class SWForm
                 ' the negative length.
                 Dim strFrist As String = Mid(Value, 1, Value.IndexOf(".")) '获取第一段固定名称  
                 First = strFrist
-                ' 2 is swDocASSEMBLY in swDocumentTypes_e. For any other document nothing is
-                ' numbered, yet the success message below still shows.
-                If swModel.GetType = 2 Then
+                ' For any document but an assembly nothing is numbered, yet the success message
+                ' below still shows.
+                If swModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
                     ' The subassembly pass must run first. NewTraverseComponent keeps any code
                     ' that already starts with First and uses it as the source of the prefix for
                     ' that assembly's children, so parts end up hung under the codes given here.

@@ -513,7 +513,7 @@ Partial Public Class SwAddin
         MyConnection.CommandTimeout = 0
         MyConnection.Open(Connstring)
 
-        If MyRecordset.State = 1 Then MyRecordset.Close()
+        If MyRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then MyRecordset.Close()
         sSql = "SELECT top 1 * from PureWater "
         MyRecordset.Open(sSql, MyConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
         If MyRecordset.EOF = False Then
