@@ -50,7 +50,6 @@ Public Class SWFastPreservation
         Dim swModelDocExt As ModelDocExtension
         swModelDocExt = swModel.Extension
 
-        Dim filePath As String = swModel.GetPathName
         Dim FileName As String = ""
         Dim Name As String = ""
         Dim ControlType As String = ""
@@ -59,8 +58,7 @@ Public Class SWFastPreservation
         Dim ProduceCodeP As String = ""
         Dim iTime As String = ""
         Dim iTimeP As String = ""
-        Dim swModelDocExt1 As ModelDocExtension = swModel.Extension
-        Dim swCustPropMgr As CustomPropertyManager = swModelDocExt1.CustomPropertyManager("")
+        Dim swCustPropMgr As CustomPropertyManager = swModelDocExt.CustomPropertyManager("")
         swFeatMgr = swModel.FeatureManager
 
         ' Get File Properties using CustomPropertyManager::Get method
@@ -111,8 +109,6 @@ Public Class SWFastPreservation
         Dim ConStr As String = "Provider=SQLOLEDB;Persist Security Info=False;Data Source=" + "192.168.55.41" + ";Initial Catalog=OBRIVIO;User ID=" + "sa" + ";Password='" + Trim(password) + "';"
         Dim Conn As New ADODB.Connection
         Dim rst As New ADODB.Recordset
-        Dim rst1 As New ADODB.Recordset
-        Dim iCmd As New ADODB.Command
         Conn.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Conn.ConnectionTimeout = 0
         Conn.CommandTimeout = 0
@@ -184,18 +180,13 @@ Public Class SWFastPreservation
         swRootComp = swConf.GetRootComponent3(True)
         Dim swModelDocExt As ModelDocExtension
         swModelDocExt = swModel.Extension
-        Dim filePath As String = swModel.GetPathName
-        Dim FileName As String = ""
         ' Name holds the serial number from TextBox1, and ControlType holds the typed name from
         ' TextBox2.
         Dim Name As String = TextBox1.Text
         Dim ControlType As String = TextBox2.Text
-        Dim ProduceCode As String = ComboBox1.Text
-        Dim swModelDocExt1 As ModelDocExtension = swModel.Extension
-        Dim swCustPropMgr As CustomPropertyManager = swModelDocExt1.CustomPropertyManager("")
+        Dim swCustPropMgr As CustomPropertyManager = swModelDocExt.CustomPropertyManager("")
         swFeatMgr = swModel.FeatureManager
         Dim OldName As String = Name + "_" + ControlType
-        Dim NewName As String = ""
 
         Dim SaveFileBox As New SaveFileDialog()
         SaveFileBox.Title = "快速保存"
@@ -205,11 +196,9 @@ Public Class SWFastPreservation
             ' The default file name is serial_name, for example "000042_Bracket.SLDASM".
             SaveFileBox.FileName = Name + "_" + ControlType + ".SLDASM"
             SaveFileBox.Filter = "装配体(*.SLDASM*)|*.SLDASM"
-            NewName = Name + "_" + ControlType + ".sldasm"
         Else
             SaveFileBox.FileName = Name + "_" + ControlType + ".SLDPRT"
             SaveFileBox.Filter = "零件(*.SLDPRT*)|*.SLDPRT"
-            NewName = Name + "_" + ControlType + ".SLDPRT"
         End If
 
         Dim result As DialogResult = SaveFileBox.ShowDialog()
@@ -226,7 +215,7 @@ Public Class SWFastPreservation
             Dim warnings As Integer
             Dim swExportPdfData As ExportPdfData
 
-            msg = swModelDocExt.SaveAs(SaveFileBox.FileName.ToString(), 0, 1, swExportPdfData, errors, warnings)
+            msg = swModelDocExt.SaveAs(SaveFileBox.FileName, 0, 1, swExportPdfData, errors, warnings)
             If Not msg Then Exit Sub
         ElseIf (result = System.Windows.Forms.DialogResult.Cancel) Then
             Exit Sub

@@ -84,7 +84,6 @@ Public Class SWForm
         If (swRootComp Is Nothing) Then
             Return
         End If
-        Dim sTitle As String = ""
         Dim Value As String = ""
         Dim ResolvedValue As String = ""
         Dim wasResolved As Boolean
@@ -121,9 +120,6 @@ Public Class SWForm
         If (swRootComp Is Nothing) Then
             Return
         End If
-        Dim sTitle As String = ""
-        Dim sOutputText As String = ""
-        Dim UPLOAD_SOFT_TYPE1 As String = ""
         Dim Value As String = ""
         Dim ResolvedValue As String = ""
         Dim KAIFAZHE As String = ""
@@ -131,8 +127,6 @@ Public Class SWForm
         Dim swCustPropMgr As CustomPropertyManager
         Dim wasResolved As Boolean
         Dim swDocExt As ModelDocExtension
-        sOutputText = swRootComp.Name2
-        sTitle = swRootComp.GetPathName
         swDocExt = swRootComp.GetModelDoc2.Extension
         swCustPropMgr = swDocExt.CustomPropertyManager("")
         swFeatMgr = swModel.FeatureManager
@@ -204,7 +198,6 @@ Public Class SWForm
         Dim ConnStr As String = "Provider=SQLOLEDB;Persist Security Info=False;Data Source=" & "192.168.55.41" & ";Initial Catalog=" & "OBRIVIO" & ";User ID=" & "sa" & ";Password='" & Trim(password) & "';"
         Dim Cnn As New ADODB.Connection()
         Dim rs As New ADODB.Recordset()
-        Dim rs1 As New ADODB.Recordset()
         Dim cmd As New ADODB.Command
         Cnn.CursorLocation = CursorLocationEnum.adUseClient
         Cnn.ConnectionTimeout = 0
@@ -245,12 +238,8 @@ Public Class SWForm
     ''' children. Serials follow the order of GetChildren.
     ''' </summary>
     Public Sub SLDASMTraverseComponent(ByVal swComp As Component2, ByVal nLevel As Long, ByVal WriteVaule As String, ByVal Prefix As String)
-        Dim i As Long, j As Long
-        Dim sPadStr As String = " " '用于缩进的次数
+        Dim i As Long
         Dim swChildComp As Component2
-        For j = 0 To nLevel - 1
-            sPadStr = sPadStr & "  "
-        Next j
         Dim vChildComp As Object
         vChildComp = swComp.GetChildren
         For i = 0 To UBound(vChildComp)
@@ -261,7 +250,6 @@ Public Class SWForm
             swDocExt = swChildComp.GetModelDoc2.Extension
             swCustPropMgr = swDocExt.CustomPropertyManager("")
 
-            Dim strPaths As String = swChildComp.GetPathName()
             Dim Value As String = ""
             Dim ResolvedValue As String = ""
             Dim Prefixs As String = ""
@@ -330,8 +318,6 @@ Public Class SWForm
             swDocExt = swChildComp.GetModelDoc2.Extension
             swCustPropMgr = swDocExt.CustomPropertyManager("")
             Dim strPaths As String = swChildComp.GetPathName()
-            Dim Prefixs As String = ""
-            Dim Value As String = ""
             Dim OOCC As String = ""
             Dim Value2 As String = ""
             Dim Value1 As String = ""
@@ -343,14 +329,11 @@ Public Class SWForm
             swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, Value1, ResolvedValue1, wasResolved)
             swCustPropMgr.Get5("PTC_WM_REVISION", True, Value3, ResolvedValue3, wasResolved)
             If (OOCC.Equals("自制件") And Value1.Equals("正在工作") And Value3.Equals("A")) Or (OOCC.Equals("自制件") And Value1.Equals("")) Then
-                Dim collect As New Collection
                 Dim sPaths As String = ""
                 If UCase(strPaths).Contains(".SLDASM") Then
                     sPaths = Replace(strPaths, ".SLDASM", ".SLDDRW")
-                    Value += ".SLDASM"
                 ElseIf UCase(strPaths).Contains(".SLDPRT") Then
                     sPaths = Replace(strPaths, ".SLDPRT", ".SLDDRW")
-                    Value += ".SLDPRT"
                 End If
 
 
@@ -359,7 +342,6 @@ Public Class SWForm
 
                 Dim swModel2 As ModelDoc2
                 swModel2 = swApp.OpenDoc6(sPaths, swDocumentTypes_e.swDocDRAWING, 0, "", iErr, iWarn)
-                Dim o As Object = swModel2
                 ' Put swModel2 in the foreground
                 swModel2 = swApp.ActiveDoc
                 Dim swView As ModelView
@@ -374,7 +356,6 @@ Public Class SWForm
                 swView.FrameState = 1
                 ' Release the model
                 swModel2.Save()
-                o = Nothing
                 swModel2 = Nothing
                 swApp.CloseDoc(sPaths)
             End If
@@ -464,7 +445,6 @@ Public Class SWForm
         Dim ConnStr As String = "Provider=SQLOLEDB;Persist Security Info=False;Data Source=" & "192.168.55.41" & ";Initial Catalog=" & "OBRIVIO" & ";User ID=" & "sa" & ";Password='" & Trim(password) & "';"
         Dim Cnn As New ADODB.Connection()
         Dim rs As New ADODB.Recordset()
-        Dim rs1 As New ADODB.Recordset()
         Dim cmd As New ADODB.Command
         Cnn.CursorLocation = CursorLocationEnum.adUseClient
         ' A timeout of 0 makes ADO wait without limit, so a server that never answers keeps the
@@ -644,15 +624,14 @@ Public Class SWForm
                     End While
                     SortLineNumber = SortLineNumber + Frist + water
                 Else
-                    Dim water1 As String = water
-                    Dim zArryer1 As Integer = Len(water1)
+                    Dim zArryer1 As Integer = Len(water)
                     Dim Frist As String = ""
                     Dim i As Object = 0
                     While i < 2 - zArryer1
                         Frist += "0"
                         i += 10
                     End While
-                    SortLineNumber = SortLineNumber + Frist + water1
+                    SortLineNumber = SortLineNumber + Frist + water
                 End If
             Else
                 ' Levels 3 and deeper turn the serial into a letter, so 2 gives "B". EnglishLetter
@@ -670,15 +649,14 @@ Public Class SWForm
                 End While
                 SortLineNumber = SortLineNumber + Frist + water
             Else
-                Dim water1 As String = water
-                Dim zArryer1 As Integer = Len(water1)
+                Dim zArryer1 As Integer = Len(water)
                 Dim Frist As String = ""
                 Dim i As Object = 0
                 While i < 2 - zArryer1
                     Frist += "0"
                     i += 10
                 End While
-                SortLineNumber = SortLineNumber + Frist + water1
+                SortLineNumber = SortLineNumber + Frist + water
             End If
         End If
 
@@ -736,12 +714,9 @@ Public Class SWForm
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         Dim swApp As SldWorks
         Dim swModel As ModelDoc2
-        Dim swAssy As AssemblyDoc
         Dim swConfMgr As ConfigurationManager
         Dim swConf As Configuration
         Dim swRootComp As Component2
-        Dim FinishTime As Double
-        Dim TotalTime As Double
         Dim swCustPropMgr As CustomPropertyManager
         Dim wasResolved As Boolean
 
@@ -750,12 +725,9 @@ Public Class SWForm
         swConfMgr = swModel.ConfigurationManager
         swConf = swConfMgr.ActiveConfiguration
         swRootComp = swConf.GetRootComponent3(True)
-        swAssy = swModel
-        Dim sTitle As String
         Dim swModelDocExt As ModelDocExtension
 
         Dim Prefix As String
-        sTitle = ""
         Dim Value As String = ""
         Dim ResolvedValue As String = ""
         swModelDocExt = swRootComp.GetModelDoc2.Extension

@@ -168,11 +168,9 @@ Partial Public Class SwAddin
         Dim Pos As Integer
         Dim StartPos As Integer
 
-        Dim newFilename As String
         Dim PATTERN As String
         Dim SWfileName As String
         Dim upperPattern As String
-        newFilename = ""
         PATTERN = "xxx"
         SWfileName = "." & PATTERN
 
@@ -236,7 +234,6 @@ Partial Public Class SwAddin
 
 
     Public Sub AddCommandMgr()
-        Dim iCmdGroup As ICommandGroup
         Dim iBmp As New BitmapHandler()
         Dim thisAssembly As System.Reflection.Assembly
         Dim Title As String = "科仪工具集"
@@ -255,8 +252,7 @@ Partial Public Class SwAddin
 
         ' Title is both the group name and the tab name. The GetCommandTab lookup below depends on
         ' that.
-        iCmdGroup = iCmdMgr.CreateCommandGroup(mainCmdGroupID, Title, ToolTip, "", -1)
-        cmdGroup = iCmdGroup
+        cmdGroup = iCmdMgr.CreateCommandGroup(mainCmdGroupID, Title, ToolTip, "", -1)
 
 
         ' Resource names must match the embedded resources under the SwVBAddin1 namespace.
@@ -501,8 +497,6 @@ Partial Public Class SwAddin
         Dim Connstring As String = "Provider=SQLOLEDB;Persist Security Info=False;Data Source=192.168.55.41;Initial Catalog=OBRIVIO;User ID=sa;Password='" & Trim(password) & "';"
         Dim MyConnection As ADODB.Connection = New ADODB.Connection
         Dim MyRecordset As ADODB.Recordset = New ADODB.Recordset
-        Dim MyCheck As ADODB.Recordset = New ADODB.Recordset
-        Dim MyCommand As New ADODB.Command
         Dim sSql As String
         Dim OldPureWater As String
         Dim Digits As Integer
@@ -545,13 +539,12 @@ Partial Public Class SwAddin
             SortLineNumber = SortLineNumber & Temp & water
         Else
             Dim Temp As String = ""
-            Dim textStr As String = water
-            Dim StrLen As Int32 = Len(textStr)
+            Dim StrLen As Int32 = Len(water)
             Dim i
             For i = 0 To Digits - StrLen - 1
                 Temp = Temp & "0"
             Next i
-            SortLineNumber = SortLineNumber & Temp & textStr
+            SortLineNumber = SortLineNumber & Temp & water
         End If
     End Sub
 
