@@ -50,33 +50,33 @@ Public Class SWFastPreservation
         Dim swModelDocExt As ModelDocExtension
         swModelDocExt = swModel.Extension
 
-        Dim FileName As String = ""
-        Dim Name As String = ""
+        Dim DocumentName As String = ""
+        Dim DocumentNameP As String = ""
         Dim ControlType As String = ""
-        Dim ControlTypreP As String = ""
+        Dim ControlTypeP As String = ""
         Dim ProduceCode As String = ""
         Dim ProduceCodeP As String = ""
-        Dim iTime As String = ""
-        Dim iTimeP As String = ""
+        Dim LifecycleState As String = ""
+        Dim LifecycleStateP As String = ""
         Dim swCustPropMgr As CustomPropertyManager = swModelDocExt.CustomPropertyManager("")
         swFeatMgr = swModel.FeatureManager
 
         ' Get File Properties using CustomPropertyManager::Get method
-        swCustPropMgr.Get5("名称", True, FileName, Name, False)
-        swCustPropMgr.Get5("制造类型", True, ControlType, ControlTypreP, False)
+        swCustPropMgr.Get5("名称", True, DocumentName, DocumentNameP, False)
+        swCustPropMgr.Get5("制造类型", True, ControlType, ControlTypeP, False)
         swCustPropMgr.Get5("流水码", True, ProduceCode, ProduceCodeP, False)
-        swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, iTime, iTimeP, False)
+        swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, LifecycleState, LifecycleStateP, False)
         ' Released documents are closed without saving or numbering.
-        If iTime.Equals("已发布") Then
+        If LifecycleState.Equals("已发布") Then
             Me.Close()
             Exit Sub
         End If
 
         ' Only documents without a 流水码 get a new serial number. Numbered ones are saved in place.
         If ProduceCode.Equals("") Then
-            GetsMaxWater(Vvalue)
-            TextBox1.Text = Vvalue
-            TextBox2.Text = FileName
+            GetsMaxWater(SerialNumber)
+            TextBox1.Text = SerialNumber
+            TextBox2.Text = DocumentName
             If ControlType.Equals("") Then
                 ComboBox1.Text = "自制件"
             Else
@@ -180,13 +180,11 @@ Public Class SWFastPreservation
         swRootComp = swConf.GetRootComponent3(True)
         Dim swModelDocExt As ModelDocExtension
         swModelDocExt = swModel.Extension
-        ' Name holds the serial number from TextBox1, and ControlType holds the typed name from
-        ' TextBox2.
-        Dim Name As String = TextBox1.Text
-        Dim ControlType As String = TextBox2.Text
+        Dim Serial As String = TextBox1.Text
+        Dim DocumentName As String = TextBox2.Text
         Dim swCustPropMgr As CustomPropertyManager = swModelDocExt.CustomPropertyManager("")
         swFeatMgr = swModel.FeatureManager
-        Dim OldName As String = Name + "_" + ControlType
+        Dim OldName As String = Serial + "_" + DocumentName
 
         Dim SaveFileBox As New SaveFileDialog()
         SaveFileBox.Title = "快速保存"
@@ -194,20 +192,20 @@ Public Class SWFastPreservation
 
         If swModel.GetType = swDocumentTypes_e.swDocASSEMBLY Then
             ' The default file name is serial_name, for example "000042_Bracket.SLDASM".
-            SaveFileBox.FileName = Name + "_" + ControlType + ".SLDASM"
+            SaveFileBox.FileName = Serial + "_" + DocumentName + ".SLDASM"
             SaveFileBox.Filter = "装配体(*.SLDASM*)|*.SLDASM"
         Else
-            SaveFileBox.FileName = Name + "_" + ControlType + ".SLDPRT"
+            SaveFileBox.FileName = Serial + "_" + DocumentName + ".SLDPRT"
             SaveFileBox.Filter = "零件(*.SLDPRT*)|*.SLDPRT"
         End If
 
         Dim result As DialogResult = SaveFileBox.ShowDialog()
 
         If (result = System.Windows.Forms.DialogResult.OK) Then
-            ' The properties are written before SaveAs so they are stored in the new file. Vvalue
-            ' still holds the serial number taken in Load.
-            swCustPropMgr.Add3("流水码", 30, Vvalue, 0)
-            swCustPropMgr.Set2("名称", ControlType)
+            ' The properties are written before SaveAs so they are stored in the new file.
+            ' SerialNumber still holds the serial number taken in Load.
+            swCustPropMgr.Add3("流水码", 30, SerialNumber, 0)
+            swCustPropMgr.Set2("名称", DocumentName)
             swCustPropMgr.Set2("制造类型", ComboBox1.Text)
             Dim msg As Boolean
 
@@ -231,7 +229,7 @@ Public Class SWFastPreservation
     ''' <summary>
     ''' Set by Load and read by Button1_Click, so it must not be reset between them.
     ''' </summary>
-    Dim Vvalue As String = ""
+    Dim SerialNumber As String = ""
     Private swModelDocExt As ModelDocExtension
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Me.Close()
