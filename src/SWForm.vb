@@ -122,8 +122,8 @@ Public Class SWForm
         End If
         Dim Value As String = ""
         Dim ResolvedValue As String = ""
-        Dim KAIFAZHE As String = ""
-        Dim Value1 As String = ""
+        Dim UploadSoftType As String = ""
+        Dim ResolvedUploadSoftType As String = ""
         Dim swCustPropMgr As CustomPropertyManager
         Dim wasResolved As Boolean
         Dim swDocExt As ModelDocExtension
@@ -135,12 +135,12 @@ Public Class SWForm
         swRootComp = swConf.GetRootComponent3(True)
         swFeatMgr = swModel.FeatureManager
         swCustPropMgr.Get5("物料编码", True, Value, ResolvedValue, wasResolved)
-        swCustPropMgr.Get5("UPLOAD_SOFT_TYPE", True, KAIFAZHE, Value1, wasResolved)
+        swCustPropMgr.Get5("UPLOAD_SOFT_TYPE", True, UploadSoftType, ResolvedUploadSoftType, wasResolved)
         ' Without a top code no prefix can be derived, so nothing is numbered.
         If Value.Equals("") Then
             MsgBox("请先填写顶层编码再执行此操作！")
         Else
-            If KAIFAZHE.Equals("com.obrivio.pdm.ProjectProduct") Or KAIFAZHE.Equals("com.obrivio.pdm.RADProduct") Then
+            If UploadSoftType.Equals("com.obrivio.pdm.ProjectProduct") Or UploadSoftType.Equals("com.obrivio.pdm.RADProduct") Then
                 ' The top code must contain a dot. Otherwise IndexOf gives -1 and Mid throws on
                 ' the negative length.
                 Dim strFrist As String = Mid(Value, 1, Value.IndexOf(".")) '获取第一段固定名称  
@@ -154,7 +154,7 @@ Public Class SWForm
                     SLDASMTraverseComponent(swRootComp, 1, Value, strFrist)
                     NewTraverseComponent(swRootComp, 1, strFrist, Value)
                 End If
-            ElseIf KAIFAZHE.Equals("com.obrivio.pdm.AssemPart") Or KAIFAZHE.Equals("com.obrivio.pdm.WeldPart") Then
+            ElseIf UploadSoftType.Equals("com.obrivio.pdm.AssemPart") Or UploadSoftType.Equals("com.obrivio.pdm.WeldPart") Then
                 '自制件 正在工作 A      配套件 正在工作 空             
                 Dim strArray() As String = Value.Split(".")
                 ' Only a top code whose third segment is "00" is numbered. A code with fewer than
@@ -222,8 +222,8 @@ Public Class SWForm
             rs.Fields("Type").Value = CInt(Type)
             rs.Update()
         Else
-            Dim StrWater As Integer = CInt(rs.Fields("Water").Value)
-            If StrWater < Water Then '大于时更新
+            Dim StoredWater As Integer = CInt(rs.Fields("Water").Value)
+            If StoredWater < Water Then '大于时更新
                 rs.Fields("Water").Value = Water
                 rs.Update()
             End If
@@ -254,12 +254,12 @@ Public Class SWForm
             Dim ResolvedValue As String = ""
             Dim Prefixs As String = ""
             Dim sCode As String = ""
-            Dim OOCC As String = ""
-            Dim Value2 As String = ""
-            Dim Value1 As String = ""
-            Dim ResolvedValue1 As String = ""
-            Dim Value3 As String = ""
-            Dim ResolvedValue3 As String = ""
+            Dim ControlType As String = ""
+            Dim ResolvedControlType As String = ""
+            Dim LifecycleState As String = ""
+            Dim ResolvedLifecycleState As String = ""
+            Dim Revision As String = ""
+            Dim ResolvedRevision As String = ""
             Dim wasResolved As Boolean
             Dim NewWater As Integer
             If UCase(swChildComp.GetPathName).Contains(".SLDASM") Then
@@ -269,13 +269,13 @@ Public Class SWForm
                     TruncatePrefixesLevels(WriteVaule, nLevel, Prefix, swChildComp.GetPathName()) '获取写入的前缀 最后去获取流水号
                 End If
 
-                swCustPropMgr.Get5("制造类型", True, OOCC, Value2, wasResolved)
-                swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, Value1, ResolvedValue1, wasResolved)
-                swCustPropMgr.Get5("PTC_WM_REVISION", True, Value3, ResolvedValue3, wasResolved)
+                swCustPropMgr.Get5("制造类型", True, ControlType, ResolvedControlType, wasResolved)
+                swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, LifecycleState, ResolvedLifecycleState, wasResolved)
+                swCustPropMgr.Get5("PTC_WM_REVISION", True, Revision, ResolvedRevision, wasResolved)
                 swCustPropMgr.Get5("物料编码", True, Value, ResolvedValue, wasResolved)
                 ' Only in-house components (制造类型 = 自制件) that are either in state 正在工作 at revision
                 ' A or have no lifecycle state get a code. All others pass an empty code down.
-                If (OOCC.Equals("自制件") And Value1.Equals("正在工作") And Value3.Equals("A")) Or (OOCC.Equals("自制件") And Value1.Equals("")) Then
+                If (ControlType.Equals("自制件") And LifecycleState.Equals("正在工作") And Revision.Equals("A")) Or (ControlType.Equals("自制件") And LifecycleState.Equals("")) Then
                     ' A code that starts with First and a dot is kept and becomes the children's
                     ' parent code. Otherwise a new serial is drawn and written to both 物料编码 and
                     ' 代号.
@@ -318,17 +318,17 @@ Public Class SWForm
             swDocExt = swChildComp.GetModelDoc2.Extension
             swCustPropMgr = swDocExt.CustomPropertyManager("")
             Dim strPaths As String = swChildComp.GetPathName()
-            Dim OOCC As String = ""
-            Dim Value2 As String = ""
-            Dim Value1 As String = ""
-            Dim ResolvedValue1 As String = ""
-            Dim Value3 As String = ""
-            Dim ResolvedValue3 As String = ""
+            Dim ControlType As String = ""
+            Dim ResolvedControlType As String = ""
+            Dim LifecycleState As String = ""
+            Dim ResolvedLifecycleState As String = ""
+            Dim Revision As String = ""
+            Dim ResolvedRevision As String = ""
             Dim wasResolved As Boolean
-            swCustPropMgr.Get5("制造类型", True, OOCC, Value2, wasResolved)
-            swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, Value1, ResolvedValue1, wasResolved)
-            swCustPropMgr.Get5("PTC_WM_REVISION", True, Value3, ResolvedValue3, wasResolved)
-            If (OOCC.Equals("自制件") And Value1.Equals("正在工作") And Value3.Equals("A")) Or (OOCC.Equals("自制件") And Value1.Equals("")) Then
+            swCustPropMgr.Get5("制造类型", True, ControlType, ResolvedControlType, wasResolved)
+            swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, LifecycleState, ResolvedLifecycleState, wasResolved)
+            swCustPropMgr.Get5("PTC_WM_REVISION", True, Revision, ResolvedRevision, wasResolved)
+            If (ControlType.Equals("自制件") And LifecycleState.Equals("正在工作") And Revision.Equals("A")) Or (ControlType.Equals("自制件") And LifecycleState.Equals("")) Then
                 Dim sPaths As String = ""
                 If UCase(strPaths).Contains(".SLDASM") Then
                     sPaths = Replace(strPaths, ".SLDASM", ".SLDDRW")
@@ -389,17 +389,17 @@ Public Class SWForm
             Dim Value As String = ""
             Dim ResolvedValue As String = ""
             Dim Prefixs As String = ""
-            Dim OOCC As String = ""
-            Dim Value2 As String = ""
-            Dim Value1 As String = ""
-            Dim ResolvedValue1 As String = ""
-            Dim Value3 As String = ""
-            Dim ResolvedValue3 As String = ""
+            Dim ControlType As String = ""
+            Dim ResolvedControlType As String = ""
+            Dim LifecycleState As String = ""
+            Dim ResolvedLifecycleState As String = ""
+            Dim Revision As String = ""
+            Dim ResolvedRevision As String = ""
             Dim wasResolved As Boolean
             Dim NewWater As Integer
-            swCustPropMgr.Get5("制造类型", True, OOCC, Value2, wasResolved)
-            swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, Value1, ResolvedValue1, wasResolved)
-            swCustPropMgr.Get5("PTC_WM_REVISION", True, Value3, ResolvedValue3, wasResolved)
+            swCustPropMgr.Get5("制造类型", True, ControlType, ResolvedControlType, wasResolved)
+            swCustPropMgr.Get5("PTC_WM_LIFECYCLE_STATE", True, LifecycleState, ResolvedLifecycleState, wasResolved)
+            swCustPropMgr.Get5("PTC_WM_REVISION", True, Revision, ResolvedRevision, wasResolved)
             swCustPropMgr.Get5("物料编码", True, Value, ResolvedValue, wasResolved)
             '计算前缀值 WriteVaule 前值 nLevel 前层
             If Not WriteVaule.Equals("") Then
@@ -408,7 +408,7 @@ Public Class SWForm
                 TruncatePrefixesLevels(WriteVaule, 3, Prefix, strPaths) '获取写入的前缀 最后去获取流水号
             End If
             Dim sCode As String = ""
-            If (OOCC.Equals("自制件") And Value1.Equals("正在工作") And Value3.Equals("A")) Or (OOCC.Equals("自制件") And Value1.Equals("")) Then
+            If (ControlType.Equals("自制件") And LifecycleState.Equals("正在工作") And Revision.Equals("A")) Or (ControlType.Equals("自制件") And LifecycleState.Equals("")) Then
                 If (Value.Equals("") Or Not Value.StartsWith(First & ".")) Then ' 判断去掉这个值是否为空
                     If UCase(strPaths).EndsWith(".SLDASM") Then
                         GetsMaxWater(nLevel, NewWater, sCode, "1", Prefix, Prefixs) '获取流水号最大数并写入日志表
@@ -615,23 +615,23 @@ Public Class SWForm
         If Type.Equals("1") Then '1是结构树 末尾不加A
             If nLevel < 3 Then
                 If Not water.EndsWith("0") Then
-                    Dim zArryer1 As Integer = Len(water)
-                    Dim Frist As String = ""
+                    Dim WaterLength As Integer = Len(water)
+                    Dim Zeros As String = ""
                     Dim i As Object = 0
-                    While i < 2 - zArryer1
-                        Frist += "0"
+                    While i < 2 - WaterLength
+                        Zeros += "0"
                         i += 10
                     End While
-                    SortLineNumber = SortLineNumber + Frist + water
+                    SortLineNumber = SortLineNumber + Zeros + water
                 Else
-                    Dim zArryer1 As Integer = Len(water)
-                    Dim Frist As String = ""
+                    Dim WaterLength As Integer = Len(water)
+                    Dim Zeros As String = ""
                     Dim i As Object = 0
-                    While i < 2 - zArryer1
-                        Frist += "0"
+                    While i < 2 - WaterLength
+                        Zeros += "0"
                         i += 10
                     End While
-                    SortLineNumber = SortLineNumber + Frist + water
+                    SortLineNumber = SortLineNumber + Zeros + water
                 End If
             Else
                 ' Levels 3 and deeper turn the serial into a letter, so 2 gives "B". EnglishLetter
@@ -640,23 +640,23 @@ Public Class SWForm
             End If
         Else '2才是末梢节点
             If Not water.EndsWith("0") Then
-                Dim zArryer1 As Integer = Len(water)
-                Dim Frist As String = ""
+                Dim WaterLength As Integer = Len(water)
+                Dim Zeros As String = ""
                 Dim i As Object = 0
-                While i < 2 - zArryer1
-                    Frist += "0"
+                While i < 2 - WaterLength
+                    Zeros += "0"
                     i += 10
                 End While
-                SortLineNumber = SortLineNumber + Frist + water
+                SortLineNumber = SortLineNumber + Zeros + water
             Else
-                Dim zArryer1 As Integer = Len(water)
-                Dim Frist As String = ""
+                Dim WaterLength As Integer = Len(water)
+                Dim Zeros As String = ""
                 Dim i As Object = 0
-                While i < 2 - zArryer1
-                    Frist += "0"
+                While i < 2 - WaterLength
+                    Zeros += "0"
                     i += 10
                 End While
-                SortLineNumber = SortLineNumber + Frist + water
+                SortLineNumber = SortLineNumber + Zeros + water
             End If
         End If
 
