@@ -169,10 +169,10 @@ Partial Public Class SwAddin
         Dim StartPos As Integer
 
         Dim PATTERN As String
-        Dim SWfileName As String
-        Dim upperPattern As String
+        Dim extension As String
+        Dim lowerFileName As String
         PATTERN = "xxx"
-        SWfileName = "." & PATTERN
+        extension = "." & PATTERN
 
         'Remove the last character
         sFileName = Trim(Left(sFileName, Len(sFileName) - 1))
@@ -181,16 +181,16 @@ Partial Public Class SwAddin
         sFileName = Trim(Left(sFileName, Len(sFileName) - Len(PATTERN)))
 
         'SolidWorks filenames are not case sensitive
-        upperPattern = LCase(sFileName)
+        lowerFileName = LCase(sFileName)
 
         n = 0
         StartPos = 1
 
         Do
-            Pos = InStr(StartPos, upperPattern, LCase(SWfileName))
+            Pos = InStr(StartPos, lowerFileName, LCase(extension))
             If Pos > 0 Then
                 n = n + 1
-                StartPos = Pos + Len(SWfileName)
+                StartPos = Pos + Len(extension)
             End If
         Loop Until Pos <= 0
 
@@ -198,11 +198,11 @@ Partial Public Class SwAddin
         ' at the second-to-last occurrence.
         i = n \ 2
 
-        upperPattern = LCase(sFileName)
+        lowerFileName = LCase(sFileName)
         StartPos = -1
 
         Do
-            Pos = InStrRev(upperPattern, LCase(SWfileName), StartPos)
+            Pos = InStrRev(lowerFileName, LCase(extension), StartPos)
             If Pos > 0 Then
                 i = i - 1
                 StartPos = Pos - 1
@@ -210,7 +210,7 @@ Partial Public Class SwAddin
         Loop Until Pos <= 0 Or i < 0
 
         'Remove the last occurence of the Pattern
-        sFileName = Left(sFileName, StartPos) & SWfileName
+        sFileName = Left(sFileName, StartPos) & extension
 
         If fileOp = 1 Then
             MsgBox("XXX_FileSave = " & sFileName)
